@@ -107,7 +107,7 @@ Public Class LicensePlateTagFactory
 
     Public Overrides Function IsValidAFI(ByVal AFI As Byte) As Boolean
         Select Case AFI
-            Case 8, 9, 10
+            Case 7
                 Return True
             Case Else
                 Return False

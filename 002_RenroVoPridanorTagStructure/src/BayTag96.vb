@@ -210,8 +210,10 @@ Partial Public Class BayTag96
     End Property
 
     Public Overrides Function GetEncodingString() As String
-        ' d3 pads AntennaConfig to three digits, so 7 prints as 007. The URI pattern takes exactly
-        ' three digits, so only values 0 to 999 give a string that ParseTagEncodingURI accepts.
+        ' The header bytes (4 and 2) are not the URI's "1.2", so the two digits come from the URI
+        ' pattern's constants. d3 pads AntennaConfig to three digits, so 7 prints as 007. The URI
+        ' pattern takes exactly three digits, so only values 0 to 999 give a string that
+        ' ParseTagEncodingURI accepts.
         Return String.Format(UriTagType & ":" &
                                 "{0}" & "." & ' header
                                 "{1}" & "." & ' sub-header
@@ -219,7 +221,7 @@ Partial Public Class BayTag96
                                 "{3}" & "." & ' aisle
                                 "{4}" & ".." & ' bay
                                 "{5:d3}",
-                                Header, SubHeader, Warehouse, Aisle, Bay, AntennaConfig)
+                                UriRegexSubHeader(1), UriRegexUserMemoryIndicator(1), Warehouse, Aisle, Bay, AntennaConfig)
     End Function
 
     Public Overloads Function CompareTo(obj As Object) As Integer

@@ -21,6 +21,7 @@ namespace NorthernApex.Logger
             this.Level = Level;
             string name = (Assembly.GetEntryAssembly() ?? Assembly.GetExecutingAssembly()).GetName().Name;
             FileName = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, name + ".log");
+            File.AppendAllText(FileName, "");
         }
 
         public void Write(LogLevel Level, string Message)

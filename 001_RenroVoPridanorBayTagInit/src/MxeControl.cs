@@ -56,6 +56,19 @@ namespace RenroVo.Pridanor.BayTagInit
 
       protected List<int> BaudRateList;
 
+      public MxeControl()
+      {
+         _EventQueue = new BlockingQueue<CtrlEvent>();
+         _WriteTagEvent = new ManualResetEvent(false);
+         _PollReaderEvent = new ManualResetEvent(false);
+         _ReadTagStopped = new AutoResetEvent(false);
+         _WriteTagStopped = new AutoResetEvent(false);
+         _ProcessTimeOutTimer = new System.Threading.Timer(HandleProcessTimeout, null, Timeout.Infinite, Timeout.Infinite);
+         BaudRateList = new List<int> { 115200, 9600, 19200, 38400, 57600, 230400, 460800, 921600 };
+         mWriteTagMgr = new WriteTagManager();
+         _MercuryComm = new MercuryComm();
+      }
+
       public class CtrlEvent
       {
          public CtrlEventId EventId;
@@ -954,9 +967,7 @@ namespace RenroVo.Pridanor.BayTagInit
       }
 
       /// <summary>
-      /// Clamps into the reader's range, e.g. 35.0 dBm becomes MaxTxPower_dBm. It reads limits from
-      /// _MercuryComm, so setting TxPower before the first connection throws
-      /// NullReferenceException.
+      /// Clamps into the reader's range, e.g. 35.0 dBm becomes MaxTxPower_dBm.
       /// </summary>
       private void UpperBoundTxPower(ref double Power)
       {

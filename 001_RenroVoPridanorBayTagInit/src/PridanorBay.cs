@@ -1,4 +1,4 @@
-using RenroVo.Pridanor.TagVerify.App;
+using static RenroVo.Pridanor.TagVerify.App;
 
 using System.Text.RegularExpressions;
 

@@ -3,7 +3,6 @@ using System.Windows.Forms;
 using NorthernApex.Logger;
 using NorthernApex.RFID.EPCglobal.TDS;
 using NorthernApex.RFID.ThingMagic;
-using NorthernApex.RFID.ThingMagic.Output;
 using NorthernApex.Utility;
 
 namespace RenroVo.Pridanor.BayTagInit

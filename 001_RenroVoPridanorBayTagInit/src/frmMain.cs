@@ -4,17 +4,16 @@ using System.ComponentModel;
 using System.Drawing;
 using System.IO.Ports;
 using System.Windows.Forms;
-using RenleTro.FTDI;
-using RenleTro.Logger;
-using RenleTro.RFID.ThingMagic;
-using RenleTro.RFID.ThingMagic.C1G2;
-using RenleTro.Threading;
-using RenleTro.Utility;
+using NorthernApex.FTDI;
+using NorthernApex.Logger;
+using NorthernApex.RFID.ThingMagic;
+using NorthernApex.RFID.ThingMagic.C1G2;
+using NorthernApex.Threading;
+using NorthernApex.Utility;
 using RenroVo.Pridanor.TagVerify;
 using RenroVo.Pridanor.TagVerify.Properties;
-using RenleTro.RFID.EPCglobal.TDS;
+using NorthernApex.RFID.EPCglobal.TDS;
 using RenroVo.Pridanor.TagStructure;
-using RenroVo.Pridanor.TagVerify.AppConfig;
 using System.Threading;
 
 namespace RenroVo.Pridanor.BayTagInit
@@ -40,7 +39,8 @@ namespace RenroVo.Pridanor.BayTagInit
         }
 
         private PridanorBay currentBay;
-        private RenleTro.RFID.ThingMagic.C1G2.RFIDTag currentRFIDTag;
+        private BayTag96 initBayTag;
+        private NorthernApex.RFID.ThingMagic.C1G2.RFIDTag currentRFIDTag;
         private MxeControl mxeControl = new MxeControl();
         private string detectedSerialPort = string.Empty;
         private IContainer components;
@@ -129,19 +129,19 @@ namespace RenroVo.Pridanor.BayTagInit
 
                 this.c_TabControl.SelectedTab = this.t_BayTagInit;
 
-                new RenroVo.Pridanor.TagStructure.BayTag96
+                this.initBayTag = new RenroVo.Pridanor.TagStructure.BayTag96
                     (
-                        filter: BayTag96.FilterValues.OtherReserved,
-                        warehouse: App.Configuration.BayTag_Warehouse,
-                        aisle: "FFF",
-                        bay: "FFFFF",
-                        serial: 0
-                    ).GetHexStringFull();
+                        FilterValue: BayTag96.FilterValues.SingleItem,
+                        Warehouse: App.Configuration.BayTag_Warehouse,
+                        Aisle: "FFF",
+                        Bay: "FF",
+                        AntennaConfig: 0
+                    );
             }
             catch (Exception ex)
             {
                 AppLogger.LogMsgUncond(
-                    LogLevel.error,
+                    LogLevel.Error,
                     "{0}.{1}(error): {2}",
                     this.Name,
                     "On Form Load",
@@ -197,7 +197,7 @@ namespace RenroVo.Pridanor.BayTagInit
             catch (Exception ex)
             {
                 AppLogger.LogMsgUncond(
-                    LogLevel.error,
+                    LogLevel.Error,
                     "{0}.{1}(error): {2}",
                     this.Name,
                     "Initializing Master RFID Reader",
@@ -223,7 +223,7 @@ namespace RenroVo.Pridanor.BayTagInit
             catch (Exception ex)
             {
                 AppLogger.LogMsgUncond(
-                    LogLevel.error,
+                    LogLevel.Error,
                     "{0}.{1}(error): {2}",
                     this.Name,
                     "Shutting Down Connection With Master RFID Reader",
@@ -252,7 +252,7 @@ namespace RenroVo.Pridanor.BayTagInit
             catch (Exception ex)
             {
                 AppLogger.LogMsgUncond(
-                    LogLevel.error,
+                    LogLevel.Error,
                     "{0}.{1}(error): {2}",
                     this.Name,
                     "Displaying Rfid Reader Connection Status",
@@ -260,7 +260,7 @@ namespace RenroVo.Pridanor.BayTagInit
             }
         }
 
-        private void MasterReader_OnRFIDTagsRead(MxeControl rfidControl, List<RenleTro.RFID.ThingMagic.C1G2.RFIDTag> readTags)
+        private void MasterReader_OnRFIDTagsRead(MxeControl rfidControl, List<NorthernApex.RFID.ThingMagic.C1G2.RFIDTag> readTags)
         {
             // Same hand-off to the UI thread as the connection handler, so labels are only touched
             // on the UI thread.
@@ -270,7 +270,7 @@ namespace RenroVo.Pridanor.BayTagInit
             this.HandleRFIDTagsRead(readTags);
         }
 
-        private void HandleRFIDTagsRead(List<RenleTro.RFID.ThingMagic.C1G2.RFIDTag> tags)
+        private void HandleRFIDTagsRead(List<NorthernApex.RFID.ThingMagic.C1G2.RFIDTag> tags)
         {
             // With several tags the read keeps running and the previous tag text stays on screen.
             // An empty list is ignored, so NO TAG only ever comes from the timeout handler.
@@ -308,6 +308,7 @@ namespace RenroVo.Pridanor.BayTagInit
                 SetupLabel(this.lb_ResultMsg, "INVALID TAG", Color.White, Color.Red);
             }
         }
+
         #endregion
 
         #region rfid control event handlers
@@ -424,10 +425,10 @@ namespace RenroVo.Pridanor.BayTagInit
 
             // Errors are always logged. Verbose logging replaces this level only when the
             // configuration enables it.
-            LogLevel appLevel = LogLevel.error;
+            LogLevel appLevel = LogLevel.Error;
 
             // Set the app log level
-            if (App.Configuration.VerboseLoggingEnabled) { appLevel = LogLevel.verbose; }
+            if (App.Configuration.VerboseLoggingEnabled) { appLevel = LogLevel.Trace; }
 
             AppLogger.Add(new FileLogger(appLevel));
         }
@@ -496,6 +497,7 @@ namespace RenroVo.Pridanor.BayTagInit
                 this.rfidTimer.Enabled = true;
             }
         }
+
         #endregion
         #region dispose of components
         /// <summary>

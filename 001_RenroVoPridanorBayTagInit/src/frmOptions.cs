@@ -3,7 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
 using NorthernApex.Windows.Forms;
-using RenroVo.Pridanor.TagVerify.App;
+using static RenroVo.Pridanor.TagVerify.App;
 using NorthernApex.FTDI;
 
 namespace RenroVo.Pridanor.BayTagInit

@@ -217,7 +217,7 @@ namespace RenroVo.Pridanor.TagVerify
         {
             // CorePort and CoreIPAdrs have no default, so a new file starts with 0 and null for
             // them.
-            if (false == base.CreatingNewConfigurationFile)
+            if (File.Exists(Path.Combine(App.GetFolderPath(), Environment.MachineName + ".json")))
                 return;
             VerboseLoggingEnabled = thedVerboseLoggingEnabled;
             Location = thedLocation;

@@ -82,8 +82,9 @@ namespace RenroVo.Pridanor.BayTagInit
                 // must handle.
                 if (theTID == null || theTID.Length == 0)
                     return null;
-                // Each word is written in hex with no separator.
-                return theTID.AsString("X", "");
+                // Each word is written as four hex digits with no separator, as RFIDTag.TagDataHexString
+                // writes it.
+                return theTID.AsString("X4", "");
             }
         }
 

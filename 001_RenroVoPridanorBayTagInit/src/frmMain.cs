@@ -183,6 +183,7 @@ namespace RenroVo.Pridanor.BayTagInit
                 this.mxeControl.ConnectionStatusChanged += this.MasterReader_OnConnectionStatusChanged;
                 this.mxeControl.RFIDProcessTimeout += this.MasterReader_OnRFIDProcessTimeout;
                 this.mxeControl.RFIDTagsRead += this.MasterReader_OnRFIDTagsRead;
+                this.mxeControl.TagWriteResponse += this.MasterReader_OnTagWriteResponse;
 
                 // The reader is only started when a port was detected. Otherwise the new control
                 // stays unstarted and RFIDReady reports its IsConnected state.
@@ -214,6 +215,7 @@ namespace RenroVo.Pridanor.BayTagInit
                     this.mxeControl.ConnectionStatusChanged -= this.MasterReader_OnConnectionStatusChanged;
                     this.mxeControl.RFIDProcessTimeout -= this.MasterReader_OnRFIDProcessTimeout;
                     this.mxeControl.RFIDTagsRead -= this.MasterReader_OnRFIDTagsRead;
+                    this.mxeControl.TagWriteResponse -= this.MasterReader_OnTagWriteResponse;
                     this.mxeControl.ShutdownWithWait(2000);
                 }
 
@@ -309,6 +311,19 @@ namespace RenroVo.Pridanor.BayTagInit
             }
         }
 
+        private void MasterReader_OnTagWriteResponse(object sender, WriteTagRecord tagRec)
+        {
+            // Same UI-thread hand-off as the other reader events.
+            if (this.InvokeRequired)
+            { this.BeginInvoke(new MxeControl.TagWriteResponseDelegate(this.MasterReader_OnTagWriteResponse), new object[] { sender, tagRec }); return; }
+
+            if (tagRec.IsSuccess)
+            { SetupLabel(this.lb_ResultMsg, "SUCCESS", Color.White, Color.Green); }
+            else if (!string.IsNullOrEmpty(tagRec.LastError))
+            { SetupLabel(this.lb_ResultMsg, tagRec.LastError, Color.White, Color.Red); }
+            else
+            { SetupLabel(this.lb_ResultMsg, tagRec.Status.ToString(), System.Windows.Forms.Control.DefaultForeColor, System.Windows.Forms.Control.DefaultBackColor); }
+        }
         #endregion
 
         #region rfid control event handlers
@@ -498,6 +513,17 @@ namespace RenroVo.Pridanor.BayTagInit
             }
         }
 
+        private void bt_InitTag_Click(object sender, EventArgs e)
+        {
+            if (this.mxeControl.IsConnected)
+            {
+                SetupLabel(this.lb_ResultMsg, "", System.Windows.Forms.Control.DefaultForeColor, System.Windows.Forms.Control.DefaultBackColor);
+
+                // Each Init starts with no tag known to the write, so every press is reported anew.
+                this.mxeControl.ClearWriteTagBuffer();
+                this.mxeControl.StartWriteTag((int)(App.Configuration.RFIDWriteTimeout_Seconds * 1000), this.initBayTag);
+            }
+        }
         #endregion
         #region dispose of components
         /// <summary>
@@ -671,6 +697,7 @@ namespace RenroVo.Pridanor.BayTagInit
             this.bt_InitTag.TextAlign = System.Drawing.ContentAlignment.TopCenter;
             this.bt_InitTag.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageBeforeText;
             this.bt_InitTag.UseVisualStyleBackColor = true;
+            this.bt_InitTag.Click += new System.EventHandler(this.bt_InitTag_Click);
             // 
             // tl_StatusBar
             // 

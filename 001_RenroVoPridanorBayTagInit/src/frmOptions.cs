@@ -5,6 +5,7 @@ using System.Windows.Forms;
 using NorthernApex.Windows.Forms;
 using static RenroVo.Pridanor.TagVerify.App;
 using NorthernApex.FTDI;
+using NorthernApex.Utility;
 
 namespace RenroVo.Pridanor.BayTagInit
 {
@@ -143,15 +144,16 @@ namespace RenroVo.Pridanor.BayTagInit
 
 		private void btnChangeResourceCode_Click(object sender, EventArgs e)
 		{
-			// The comparison is ordinal and case-sensitive. The new code is saved at once through
-			// Configuration.Write, whether or not the dialog later closes with OK.
-			if (Configuration.InstalledResourceCode == this.txtCurrentCode.Text)
+			// The setting holds the code's SHA-256, as the password prompt compares it, so the typed
+			// codes are hashed. The new code is saved at once through Configuration.Write, whether or
+			// not the dialog later closes with OK.
+			if (Configuration.InstalledResourceCode == Security.EncryptStringSHA256(this.txtCurrentCode.Text))
 			{
 				// The fields are cleared only on success, so after a mismatch the user can correct
 				// the entries.
 				if (this.txtNewCode.Text == this.txtConfirmCode.Text)
 				{
-					Configuration.InstalledResourceCode = this.txtNewCode.Text;
+					Configuration.InstalledResourceCode = Security.EncryptStringSHA256(this.txtNewCode.Text);
 					Configuration.Write();
 					this.txtCurrentCode.Text = null;
 					this.txtNewCode.Text = null;
@@ -876,6 +878,7 @@ namespace RenroVo.Pridanor.BayTagInit
 			btnChangeResourceCode.Size = new Size(196, 37);
 			btnChangeResourceCode.TabIndex = 0;
 			btnChangeResourceCode.Text = "Change code";
+			btnChangeResourceCode.Click += btnChangeResourceCode_Click;
 			btnChangeResourceCode.UseVisualStyleBackColor = true;
 			// 
 			// txtConfirmCode

@@ -49,7 +49,7 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
         [Fact]
         public void TheFirstStartWritesTheDefaultsAndALaterStartKeepsAnEditedValue()
         {
-            string file = Path.Combine(App.GetFolderPath(), System.Environment.MachineName + ".json");
+            string file = Station.SettingsFile;
             File.Delete(file);
             AppConfig first = new AppConfig();
             first.Initialize();

@@ -120,7 +120,7 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
                 Assert.Equal(new[] { "Enter Password", "Invalid Password", "Enter Password", "Enter Password", "RFID Settings", "General Settings|netTcp_Core" }, dialogs.Said);
                 Assert.Equal(25, Station.Private<MxeControl>(form, "mxeControl").TxPower);
                 Assert.Equal(2000, form.rfidTimer.Interval);
-                Assert.Contains("\"TxPower_dBm\": 25.0", File.ReadAllText(Path.Combine(App.GetFolderPath(), System.Environment.MachineName + ".json")));
+                Assert.Contains("\"TxPower_dBm\": 25.0", File.ReadAllText(Station.SettingsFile));
                 form.Close();
             }
         }
@@ -158,7 +158,7 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
                 Assert.Equal(new[] { "Enter Password", "RFID Settings", "Security Settings", "The current code is not correct",
                                      "The new code and its confirmation do not match", "cleared: ", "Enter Password", "Invalid Password",
                                      "Enter Password", "RFID Settings" }, dialogs.Said);
-                Assert.Contains(Security.EncryptStringSHA256("9999"), File.ReadAllText(Path.Combine(App.GetFolderPath(), System.Environment.MachineName + ".json")));
+                Assert.Contains(Security.EncryptStringSHA256("9999"), File.ReadAllText(Station.SettingsFile));
                 form.Close();
             }
         }

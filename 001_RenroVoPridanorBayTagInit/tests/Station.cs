@@ -25,6 +25,8 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
 
         public static readonly string Folder = Path.Combine(Path.GetTempPath(), "baytaginit-tests-" + Guid.NewGuid().ToString("N"));
 
+        public static string SettingsFile => Path.Combine(RenroVo.Pridanor.TagVerify.App.GetFolderPath(), Environment.MachineName + ".json");
+
         static Station()
         {
             Directory.CreateDirectory(Folder);

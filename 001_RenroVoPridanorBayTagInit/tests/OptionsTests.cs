@@ -18,6 +18,7 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
         [InlineData("txtTxPower", "30.01", "TabCentral")]
         public void OkChecksEachFieldAgainstItsRule(string Field, string Text, string BadPage)
         {
+            Station.Field(false);
             MxeControl mxe = new MxeControl();
             using (frmOptions options = new frmOptions(false, ref mxe))
             using (Dialogs dialogs = new Dialogs())

@@ -25,7 +25,7 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
 
         public static readonly string Folder = Path.Combine(Path.GetTempPath(), "baytaginit-tests-" + Guid.NewGuid().ToString("N"));
 
-        public static string SettingsFile => Path.Combine(RenroVo.Pridanor.TagVerify.App.GetFolderPath(), Environment.MachineName + ".json");
+        public static string SettingsFile => RenroVo.Pridanor.TagVerify.AppConfig.ConfigurationFile;
 
         static Station()
         {

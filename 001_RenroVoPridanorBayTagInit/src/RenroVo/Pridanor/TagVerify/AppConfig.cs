@@ -217,7 +217,7 @@ namespace RenroVo.Pridanor.TagVerify
         {
             // CorePort and CoreIPAdrs have no default, so a new file starts with 0 and null for
             // them.
-            if (File.Exists(Path.Combine(App.GetFolderPath(), Environment.MachineName + ".json")))
+            if (File.Exists(ConfigurationFile))
                 return;
             VerboseLoggingEnabled = thedVerboseLoggingEnabled;
             Location = thedLocation;
@@ -251,6 +251,9 @@ namespace RenroVo.Pridanor.TagVerify
         } 
         #endregion
 
+        /// <summary>The machine's JSON settings file.</summary>
+        internal static string ConfigurationFile => Path.Combine(App.GetFolderPath(), Environment.MachineName + ".json");
+
         /// <summary>
         /// Gets the ConfigurationProvider to use on Initialize of the class.
         /// </summary>
@@ -263,7 +266,7 @@ namespace RenroVo.Pridanor.TagVerify
             var provider = new JsonFileConfigurationProvider<AppConfig>()
             {
                 ConfigurationSection = sectionName,
-                JsonConfigurationFile = Path.Combine(App.GetFolderPath(), Environment.MachineName + ".json"),
+                JsonConfigurationFile = ConfigurationFile,
                 EncryptionKey = "nfE2$K66!opl-1",
                 PropertiesToEncrypt = ""
             };

@@ -13,6 +13,8 @@ namespace RenroVo.Pridanor.BayTagInit
     /// </summary>
     public class InventoryTagManager : SortedDictionary<string, TagRecord>
     {
+        public InventoryTagManager() : base(StringComparer.Ordinal) { }
+
         public void UpsertTagRecord(TagRecord TagRec)
         {
             try

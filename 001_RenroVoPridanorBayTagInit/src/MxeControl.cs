@@ -795,6 +795,7 @@ namespace RenroVo.Pridanor.BayTagInit
                ReaderInformationChange(this, _MercuryComm.ReaderInfo);
             }
             _IsIdle = true;
+            SetState(CtrlState.Idle);
          }
          else
          {
@@ -1131,6 +1132,7 @@ namespace RenroVo.Pridanor.BayTagInit
          }
          _WriteTagEvent.Reset();
          _ProcessTimeOutTimer.Change(Timeout.Infinite, Timeout.Infinite);
+         _IsIdle = true;
          SetState(CtrlState.Idle);
       }
 

@@ -22,8 +22,14 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
         [Fact]
         public void ConnectsToTheReaderAndStops()
         {
-            MxeControl mxe = Connected();
-            Assert.True(mxe.IsConnected);
+            Station.Field(true);
+            MxeControl mxe = new MxeControl { SerialNumber = Station.Serial, TxPower = 35 };
+            Assert.Equal(30, mxe.TxPower);
+            ManualResetEvent idle = new ManualResetEvent(false);
+            mxe.StatusChange += (sender, status) => { if (status == MxeControl.CtrlState.Idle) idle.Set(); };
+            mxe.Start();
+            Assert.True(idle.WaitOne(5000));
+            Assert.True(mxe.IsConnected && mxe.IsIdle);
             Assert.True(mxe.ShutdownWithWait(3000));
             Assert.False(mxe.IsRunning);
             Assert.False(mxe.IsConnected);

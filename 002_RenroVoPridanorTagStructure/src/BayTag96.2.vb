@@ -152,7 +152,7 @@ Public Class LicensePlateTag96
     Implements IComparable(Of LicensePlateTag96), IEquatable(Of LicensePlateTag96)
 
 #Region "Declare Constant Variable(s)"
-    Public Const DefaultPC As UShort = &H3508
+    Public Const DefaultPC As UShort = &H3507
     Public Const NumBits As Integer = 96
     Public Const EncodingScheme As String = "Daltanor-LicensePlateTag"
     Public Const UriTagType As String = "daltanor-lptag"
@@ -248,7 +248,7 @@ Public Class LicensePlateTag96
         Try
             retval = IsPrefixValid(GetEPCField(EPCFieldID.GS1_LicensePlate_PrefixReference, 95UI, 80UI, 8UI))
             If retval = True Then
-                IsLicensePlateValid(GetEPCField(EPCFieldID.GS1_LicensePlate_LicensePlateReference, 79UI, 0UI, 8UI))
+                retval = IsLicensePlateValid(GetEPCField(EPCFieldID.GS1_LicensePlate_LicensePlateReference, 79UI, 0UI, 8UI))
             End If
         Catch ex As Exception
             retval = False
@@ -296,8 +296,14 @@ Public Class LicensePlateTag96
         Enc = TryConvertTagHexToEPCEncoding(HexString)
 
         ' The constructor throws ArgumentException for an identifier other than 0, 7 or 8, and
-        ' that exception is not caught here.
-        If Enc IsNot Nothing Then res = New LicensePlateTag96(Enc.ProtocolControl, Enc.GetEPCData)
+        ' that gives Nothing.
+        If Enc IsNot Nothing Then
+            Try
+                res = New LicensePlateTag96(Enc.ProtocolControl, Enc.GetEPCData)
+            Catch ex As Exception
+                Return Nothing
+            End Try
+        End If
 
         If res IsNot Nothing AndAlso res.IsValid = True Then
             Return res
@@ -459,8 +465,7 @@ Public Class LicensePlateTag96
 
     Protected Shared Function IsLicensePlateValid(ByVal EncodedLicensePlate() As Byte) As Boolean
         Try
-            Call DecodeLicensePlate(EncodedLicensePlate)
-            Return True
+            If DecodeLicensePlate(EncodedLicensePlate) <> String.Empty Then Return True
         Catch ex As Exception
         End Try
         Return False

@@ -352,7 +352,7 @@ Partial Public Class BayTag96
             If EPCEncoding IsNot Nothing Then
                 Try
                     ' The tag is built directly from the parsed words, not taken from the
-                    ' factory's result type. The constructor throws for an AFI outside &H07 to
+                    ' factory's result type. The constructor throws for an AFI outside &H08 to
                     ' &H0A, and that gives Nothing.
                     BayTag = New BayTag96(EPCEncoding.ProtocolControl, EPCEncoding.GetEPCData())
                 Catch ex As Exception
@@ -485,7 +485,7 @@ Partial Public Class BayTag96
         Else
             Dim AFI As Byte = GetAFIFromPC(Gen2PC)
             Try
-                AFIToFilterValue(AFI)
+                ValidateFilterValue(AFIToFilterValue(AFI))
             Catch ex As Exception
                 Return False
             End Try
@@ -759,7 +759,7 @@ Partial Public Class BayTag96
         ' FilterValueToAFI maps SingleItem, Grouping and Pallet to &H08, &H09 and &H0A. The
         ' reserved filter values 3 to 7 map to &H0B to &H0F and are refused here, before any EPC
         ' data is loaded.
-        If (AFI < &H7) OrElse (AFI > &HA) Then
+        If (AFI < &H8) OrElse (AFI > &HA) Then
 
             Throw New ArgumentException(String.Format("Unknown AFI from Gen2PC: {0} --  {1}", Gen2PC, AFI), "Gen2PC")
         Else

@@ -12,11 +12,11 @@ Imports System.Text.RegularExpressions
 <CLSCompliant(False)> _
 Public Class LicensePlateTag128
     Inherits NApexTag
-    Implements IComparable(Of BayTag96), IEquatable(Of BayTag96)
+    Implements IComparable(Of LicensePlateTag128), IEquatable(Of LicensePlateTag128)
 
 #Region "Constants"
 
-    Public Const DefaultPC As UShort = 12551 '0x3107
+    Public Const DefaultPC As UShort = 16647 '0x4107
 
     Public Const NumBits As Integer = 128
 
@@ -86,16 +86,17 @@ Public Class LicensePlateTag128
             Return GetEPCField(Of String)("LicensePlateRef", 75, 72, AddressOf DecodeLicensePlate)
         End Get
         Set(value As String)
-            SetEPCField(Of String)("LicensePlateRef", 79, 72, AddressOf EncodeLicensePlate, value)
+            SetEPCField(Of String)("LicensePlateRef", 75, 72, AddressOf EncodeLicensePlate, value)
         End Set
     End Property
 
     Public Overrides Function GetEncodingString() As String
-        ' Reading Prefix and LicensePlate decodes the stored bits, so this can throw
-        ' EPCFieldInvalidException when they do not match their patterns.
+        ' The first two parts are the digits of PrefixRefPattern and LicensePlateRei, as the
+        ' URI pattern takes them. Reading Prefix and LicensePlate decodes the stored bits, so this
+        ' can throw EPCFieldInvalidException when they do not match their patterns.
         Return String.Format("urn:napex:tag:daltanor-lptag:{0}.{1}.{2}.{3}", _
-                             Header, _
-                             SubHeader, _
+                             PrefixRefPattern.Chars(1), _
+                             LicensePlateRei.Chars(1), _
                              Me.Prefix, _
                              Me.LicensePlate _
                             )
@@ -108,11 +109,11 @@ Public Class LicensePlateTag128
         Return Compare(Me, TryCast(obj, NApexTag))
     End Function
 
-    Public Function CompareTo(ByVal other As BayTag96) As Integer Implements System.IComparable(Of BayTag96).CompareTo
+    Public Function CompareTo(ByVal other As LicensePlateTag128) As Integer Implements System.IComparable(Of LicensePlateTag128).CompareTo
         Return Compare(Me, other)
     End Function
 
-    Public Overloads Function Equals(ByVal other As BayTag96) As Boolean Implements System.IEquatable(Of BayTag96).Equals
+    Public Overloads Function Equals(ByVal other As LicensePlateTag128) As Boolean Implements System.IEquatable(Of LicensePlateTag128).Equals
         ' Equality is defined by the comparison result, so it always agrees with CompareTo.
         Return Compare(Me, other) = 0
     End Function
@@ -148,20 +149,20 @@ Public Class LicensePlateTag128
 
     Public Shared Function TryConvertTagDataToLicensePlateTag128(ByVal Data As UShort()) As LicensePlateTag128
         If Data Is Nothing Then Return Nothing
-        ' The full tag memory is one PC word followed by six EPC words. Any other length returns
+        ' The full tag memory is one PC word followed by eight EPC words. Any other length returns
         ' Nothing instead of throwing.
-        If Data.Length <> 7 Then Return Nothing
+        If Data.Length <> 9 Then Return Nothing
         Dim PC As UShort = Data(0%)
-        ' Takes the six words that follow the PC word.
-        Dim EPCData As UShort() = ArrayEx.GetSubset(Of UShort)(Data, 1%, 6%)
+        ' Takes the eight words that follow the PC word.
+        Dim EPCData As UShort() = ArrayEx.GetSubset(Of UShort)(Data, 1%, 8%)
 
         Return TryConvertTagDataToLicensePlateTag128(PC, EPCData)
     End Function
 
     Public Shared Function TryConvertTagDataToLicensePlateTag128(ByVal Gen2PC As UShort, ByVal EPCData As UShort()) As LicensePlateTag128
         If EPCData Is Nothing Then Return Nothing
-        ' Only six-word EPC data is passed on; anything else returns Nothing.
-        If EPCData.Length <> 6 Then Return Nothing
+        ' Only eight-word EPC data is passed on; anything else returns Nothing.
+        If EPCData.Length <> 8 Then Return Nothing
 
         Dim en As EPCEncoding = TryConvertTagDataToEPCEncoding(Gen2PC, EPCData)
         ' Data that decodes to a different tag type also yields Nothing here.
@@ -194,8 +195,8 @@ Public Class LicensePlateTag128
                     ArrayEx.AsString(EPCData, "X4", "") _
                     )
 
-            ' For a PC of 12551 and six EPC words, the string is "3107" followed by 24 hex digits,
-            ' 28 characters in all.
+            ' For a PC of 16647 and eight EPC words, the string is "4107" followed by 32 hex digits,
+            ' 36 characters in all.
             Dim tagenc As EPCEncoding = Nothing
             ' The result is taken from tagenc alone. Any exception is turned into Nothing by the
             ' Catch below, so callers never see a throw.
@@ -246,12 +247,13 @@ Public Class LicensePlateTag128
             Dim items As String() = Uri.Split(New Char() {":"c})(4).Split(New Char() {"."c})
             Dim headerBlock As Byte = CType(items(0), Byte)
             Dim subHeaderBlock As Byte = CType(items(1), Byte)
-            Dim prefix As UInt16 = CType(items(2), UInt16)
-            Dim licensePlate As UInt16 = CType(items(3), UInt16)
-            Dim epcFormatInt As UInt16 = CType(items(7), UInt16)
+            Dim prefix As String = items(2)
+            Dim licensePlate As String = items(3)
+            ' The body has four parts; the first, as in the header, names the format.
+            Dim epcFormatInt As UInt16 = CType(items(0), UInt16)
 
             Try
-                Return New LicensePlateTag128(CType(prefix, UInteger).ToString, CType(licensePlate, UInteger).ToString)
+                Return New LicensePlateTag128(prefix, licensePlate)
             Catch ex As Exception
                 Throw ex
             End Try

@@ -98,6 +98,7 @@ Public Class BayTag96Tests
         Assert.True(BayTag96.IsValidGen2PC(&H3108US))
         Assert.False(BayTag96.IsValidGen2PC(&H2908US)) ' five words
         Assert.False(BayTag96.IsValidGen2PC(&H3008US)) ' no NSI toggle
+        Assert.False(BayTag96.IsValidGen2PC(&H3120US)) ' AFI far above the filter values
     End Sub
 End Class
 
@@ -116,6 +117,7 @@ Public Class LicensePlateTag96Tests
         Assert.Equal("IL0123456789", LicensePlateTag96.TryConvertTagDataToLicensePlateTag96(Tag.GetFullData()).LicensePlateFull)
         Assert.Equal("IL0123456789", LicensePlateTag96.TryConvertRawURItoLicensePlateTag96(Tag.GetEncodingString()).LicensePlateFull)
         Assert.True(LicensePlateTag96.IsValidGen2PC(Tag.ProtocolControl))
+        Assert.True(LicensePlateTag96.IsValidGen2PC(LicensePlateTag96.TryConvertTagHexToLicensePlateTag96(Tag.GetHexStringFull()).ProtocolControl))
         Assert.False(LicensePlateTag96.IsValidGen2PC(&H3108US))
     End Sub
 
@@ -124,5 +126,7 @@ Public Class LicensePlateTag96Tests
         Assert.Throws(Of EPCFieldInvalidException)(Function() New LicensePlateTag96("XX", "0123456789"))
         Assert.Throws(Of EPCFieldInvalidException)(Function() New LicensePlateTag96("IL", "012345678"))
         Assert.Throws(Of EPCUriInvalidException)(Function() LicensePlateTag96.ParseTagEncodingURI("daltanor-lptag:il.0123456789"))
+        Assert.Null(LicensePlateTag96.TryConvertTagHexToLicensePlateTag96("3507494C3031323334353637382D")) ' plate ends in "-"
+        Assert.Null(LicensePlateTag96.TryConvertTagHexToLicensePlateTag96("3109040257303141303242330007")) ' a bay tag's AFI
     End Sub
 End Class

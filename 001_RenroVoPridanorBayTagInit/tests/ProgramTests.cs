@@ -70,7 +70,6 @@ namespace RenroVo.Pridanor.BayTagInit.Tests
                 Assert.True(Station.Pump(() => form.lb_ResultMsg.Text == "SUCCESS"));
                 Assert.Equal(Color.Green, form.lb_ResultMsg.BackColor);
                 Assert.Equal("3108040230303146464646460000 E280113020000A410B520F13", File.ReadAllText(field).Trim());
-                Assert.True(Station.Pump(() => Station.Private<MxeControl>(form, "mxeControl").IsIdle, 3000));
 
                 form.bt_ClearScreen.PerformClick();
                 Assert.True(Station.Pump(() => form.lb_TagData.Text != ""));

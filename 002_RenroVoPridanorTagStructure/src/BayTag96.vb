@@ -420,11 +420,9 @@ Partial Public Class BayTag96
             ' 4 is the body. A body such as 1.2.W01.A02.B3..007 splits on "." into seven parts,
             ' and the ".." leaves part 5 empty, which is why AntennaConfig is read from part 6.
             Dim Words As String() = Uri.Split(":")(4).Split(".")
-            Dim Header As Byte = CByte(Words(0))
-            Dim Sub_Header As Byte = CByte(Words(1))
-            Dim Warehouse As String = CStr(Words(2))
-            Dim Aisle As String = CStr(Words(3))
-            Dim Bay As String = CStr(Words(4))
+            Dim Warehouse As String = Words(2)
+            Dim Aisle As String = Words(3)
+            Dim Bay As String = Words(4)
             Dim AntennaConfig As UInt16 = CUShort(Words(6))
 
             Try
@@ -527,15 +525,13 @@ Partial Public Class BayTag96
     Protected Shared Function EncodeSubHeader(SubHeader As String) As Byte()
         If String.IsNullOrEmpty(SubHeader) Then
             Throw New EPCFieldInvalidException(EncodingScheme, "Sub Header", SubHeader, "Cannot be Nothing, Null, Empty or White Space.")
-        ElseIf SubHeader.Length > 1 Then
-            Throw New EPCFieldOutOfRangeException(EncodingScheme, "Sub Header", SubHeader, 1, 1)
+        ElseIf SubHeader.Length > MaxSubHeaderRefLength Then
+            Throw New EPCFieldOutOfRangeException(EncodingScheme, "Sub Header", SubHeader, MinSubHeaderRefLength, MaxSubHeaderRefLength)
         Else
-            Dim v As String = SubHeader
-
-            If Not Text.RegularExpressions.Regex.IsMatch(v, UriRegexUserMemoryIndicator) Then
+            If Not Text.RegularExpressions.Regex.IsMatch(SubHeader, UriRegexUserMemoryIndicator) Then
                 Throw New EPCFieldInvalidException(EncodingScheme, "Sub Header", SubHeader)
             Else
-                Return Text.Encoding.UTF8.GetBytes(v)
+                Return Text.Encoding.UTF8.GetBytes(SubHeader)
             End If
         End If
     End Function
@@ -547,8 +543,8 @@ Partial Public Class BayTag96
         ' below.
         If EncodedSubHeader Is Nothing Then
             Throw New EPCFieldInvalidException(EncodingScheme, "Sub Header", EncodedSubHeader, "Cannot be Nothing, Null, Empty or White Space.")
-        ElseIf EncodedSubHeader.Length > 1 Then
-            Throw New EPCFieldOutOfRangeException(EncodingScheme, "Sub Header", EncodedSubHeader, 1, 1)
+        ElseIf EncodedSubHeader.Length > MaxSubHeaderRefLength Then
+            Throw New EPCFieldOutOfRangeException(EncodingScheme, "Sub Header", EncodedSubHeader, MinSubHeaderRefLength, MaxSubHeaderRefLength)
         Else
             Result = String.Empty
 

@@ -104,7 +104,7 @@ Public Class LicensePlateTag96
     ''' plate that is not ten characters of 0-9 and A-Z.
     ''' </summary>
     Public Sub New(ByVal Prefix As String, ByVal LicensePlate As String)
-        MyBase.New(NumBits, 7UI, 4UI, 2UI)
+        MyBase.New(NumBits, 7UI, HeaderStandard, 2UI)
         Me.Prefix = Prefix
         Me.LicensePlate = LicensePlate
     End Sub
@@ -166,7 +166,7 @@ Public Class LicensePlateTag96
     End Function
 
     Public Shared Shadows Function Compare(ByVal v1 As NApex.NApexTag, ByVal v2 As NApex.NApexTag) As Integer
-        Return EPCMemory.Compare(CType(v1, EPCMemory), CType(v2, EPCMemory))
+        Return EPCMemory.Compare(v1, v2)
     End Function
 
     Public Overloads Function IsValid() As Boolean

@@ -34,7 +34,7 @@ namespace RenroVo.Pridanor.BayTagInit
 
       protected byte mGen2StartingQ = 0;
 
-      private string mPreviousTagEPC = null;
+      private string mPreviousTagTID = null;
 
       protected WriteTagManager mWriteTagMgr;
 
@@ -488,7 +488,7 @@ namespace RenroVo.Pridanor.BayTagInit
 
       public void ClearWriteTagBuffer()
       {
-         mPreviousTagEPC = null;
+         mPreviousTagTID = null;
          mWriteTagMgr = new WriteTagManager();
       }
 
@@ -935,7 +935,6 @@ namespace RenroVo.Pridanor.BayTagInit
       {
          bool BRetVal = false;
 
-         BRetVal = false;
          BRetVal = _MercuryComm.SetWriteTxPower((ushort)(_TxPower_dBm * 100));
          if (BRetVal)
          {
@@ -944,7 +943,7 @@ namespace RenroVo.Pridanor.BayTagInit
          if (BRetVal)
          {
             // The same port is given for both arguments of SetSingleTagAntennaPort.
-            BRetVal = _MercuryComm.SetSingleTagAntennaPort((Antennas)Antenna, (Antennas)Antenna);
+            BRetVal = _MercuryComm.SetSingleTagAntennaPort(Antenna, Antenna);
          }
          if (BRetVal)
          {
@@ -1137,7 +1136,7 @@ namespace RenroVo.Pridanor.BayTagInit
       }
 
       /// <summary>
-      /// Handles one write poll. The target tag is keyed by its TID hex string; mPreviousTagEPC
+      /// Handles one write poll. The target tag is keyed by its TID hex string; mPreviousTagTID
       /// holds the TID of the tag being written so a swap between polls is caught. The sequence per
       /// tag is write, then a later read to verify. BRetVal is never set true, so the result is
       /// always false.
@@ -1162,9 +1161,9 @@ namespace RenroVo.Pridanor.BayTagInit
                if (TagList.Count > 1)
                {
                   WriteTagRecord Resp = null;
-                  if (!String.IsNullOrEmpty(mPreviousTagEPC) && mWriteTagMgr.ContainsKey(mPreviousTagEPC))
+                  if (!String.IsNullOrEmpty(mPreviousTagTID) && mWriteTagMgr.ContainsKey(mPreviousTagTID))
                   {
-                     Resp = mWriteTagMgr[mPreviousTagEPC];
+                     Resp = mWriteTagMgr[mPreviousTagTID];
                      Resp.LastError = String.Format("More than one tag was found ({0} tags found).   Remove all but one tag from Read Zone", TagList.Count);
                      Resp.ErrorCode = WriteTagRecord.TagError.NewTagError;
                   }
@@ -1172,7 +1171,7 @@ namespace RenroVo.Pridanor.BayTagInit
                   {
                      Resp = new WriteTagRecord(String.Format("More than one tag was found ({0} tags found).   Remove all but one tag from Read Zone", TagList.Count), WriteTagRecord.TagError.NewTagError);
                   }
-                  mPreviousTagEPC = null;
+                  mPreviousTagTID = null;
                   HandleWriteEPCResponse(Resp);
                   return (false);
                }
@@ -1181,22 +1180,22 @@ namespace RenroVo.Pridanor.BayTagInit
                WriteTagRecord TRespRec = null;
 
                // Previous Tag Detected?
-               if (!String.IsNullOrWhiteSpace(mPreviousTagEPC) && (mPreviousTagEPC != foundTag.TagDataHexString))
+               if (!String.IsNullOrWhiteSpace(mPreviousTagTID) && (mPreviousTagTID != foundTag.TagDataHexString))
                {
                   // A tag was previously processed, but the currently seen tag does not match the previous
                   // tag.
-                  AppLogger.LogMsg(LogLevel.Warning, "WatchForWriteTagResponses():  New tag {0} found when waiting for read of new tag {1}", mPreviousTagEPC, foundTag.TagDataHexString);
-                  if (mWriteTagMgr.ContainsKey(mPreviousTagEPC))
+                  AppLogger.LogMsg(LogLevel.Warning, "WatchForWriteTagResponses():  New tag {0} found when waiting for read of new tag {1}", mPreviousTagTID, foundTag.TagDataHexString);
+                  if (mWriteTagMgr.ContainsKey(mPreviousTagTID))
                   {
-                     TRespRec = mWriteTagMgr[mPreviousTagEPC];
+                     TRespRec = mWriteTagMgr[mPreviousTagTID];
                      TRespRec.ErrorCode = WriteTagRecord.TagError.NewTagError;
                      TRespRec.LastError = "Tag with No EPC, TID=" + TRespRec.TIDAsString + " was previously scanned but Tag removed or Disconnected before verification complete.   Found TID=" + foundTag.TagDataHexString;
                   }
                   else
                   {
-                     TRespRec = new WriteTagRecord("Tag with No EPC, TID=" + mPreviousTagEPC + " was previously scanned but Tag removed or Disconnected before verification complete.   Found TID=" + foundTag.TagDataHexString, WriteTagRecord.TagError.NewTagError);
+                     TRespRec = new WriteTagRecord("Tag with No EPC, TID=" + mPreviousTagTID + " was previously scanned but Tag removed or Disconnected before verification complete.   Found TID=" + foundTag.TagDataHexString, WriteTagRecord.TagError.NewTagError);
                   }
-                  mPreviousTagEPC = null;
+                  mPreviousTagTID = null;
                   HandleWriteEPCResponse(TRespRec);
                   return (false);
                }
@@ -1210,7 +1209,7 @@ namespace RenroVo.Pridanor.BayTagInit
 
                // If still talking with the same tag, continue
                TRespRec = mWriteTagMgr[foundTag.TagDataHexString];
-               mPreviousTagEPC = foundTag.TagDataHexString;
+               mPreviousTagTID = foundTag.TagDataHexString;
                if (!IsNewTag)
                {
                   // Same Tag
@@ -1219,12 +1218,12 @@ namespace RenroVo.Pridanor.BayTagInit
                      case WriteTagRecord.TagStatus.Verified:
                         TRespRec.LastError = "Tag has already been processed";
                         TRespRec.ErrorCode = WriteTagRecord.TagError.AlreadyVerified;
-                        mPreviousTagEPC = null;
+                        mPreviousTagTID = null;
                         HandleWriteEPCResponse(TRespRec);
                         break;
 
                      case WriteTagRecord.TagStatus.AlreadyEncodedTag:
-                        mPreviousTagEPC = null;
+                        mPreviousTagTID = null;
                         HandleWriteEPCResponse(TRespRec);
                         break;
 
@@ -1265,7 +1264,7 @@ namespace RenroVo.Pridanor.BayTagInit
                            _WriteTagEvent.Reset();
                            TRespRec.Status = WriteTagRecord.TagStatus.Verified;
                            TRespRec.ErrorCode = WriteTagRecord.TagError.Success;
-                           mPreviousTagEPC = null;
+                           mPreviousTagTID = null;
                            HandleWriteEPCResponse(TRespRec);
                         }
                         break;

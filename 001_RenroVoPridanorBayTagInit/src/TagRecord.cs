@@ -143,7 +143,7 @@ namespace RenroVo.Pridanor.BayTagInit
         {
             TagId = OriginalTag.GetHexStringFull();
             this.OriginalTag = EPCEncodingFactory.Create(OriginalTag);
-            this.NewTag = EPCEncodingFactory.Create(NewTag); ;
+            this.NewTag = EPCEncodingFactory.Create(NewTag);
             FirstSeen = DateTime.Now;
             LastSeen = DateTime.Now;
             Status = TagStatus.Read;

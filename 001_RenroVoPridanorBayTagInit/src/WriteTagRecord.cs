@@ -175,7 +175,7 @@ namespace RenroVo.Pridanor.BayTagInit
         /// True only when the tag is Verified and its error code is Success; either one alone is
         /// not enough.
         /// </summary>
-        public bool IsSuccess => (Status == TagStatus.Verified && ErrorCode == TagError.Success) ? true : false;
+        public bool IsSuccess => Status == TagStatus.Verified && ErrorCode == TagError.Success;
 
         /// <summary>
         /// Returns True only if this tag is old and has not been seen recently.

@@ -478,7 +478,7 @@ namespace RenroVo.Pridanor.BayTagInit
         {
             bool validated = false;
 
-            using (frmEnterPassword frmPassword = new frmEnterPassword() { })
+            using (frmEnterPassword frmPassword = new frmEnterPassword())
             {
                 if (frmPassword.ShowDialog() == DialogResult.OK)
                 {

@@ -58,7 +58,7 @@ namespace RenroVo.Pridanor.TagVerify
         /// <summary>
         /// Transmit power default, in dBm, matching the TxPower_dBm property.
         /// </summary>
-        private const double theoTxPower = 21;
+        private const double thedTxPower = 21;
         /// <summary>
         /// Write timeout default, in seconds, matching RFIDWriteTimeout_Seconds.
         /// </summary>
@@ -226,7 +226,7 @@ namespace RenroVo.Pridanor.TagVerify
             InstalledResourceCode2 = thedInstalledResourceCode2;
             InstalledResourceCode3 = thedInstalledResourceCode3;
             RFIDSerialNumber = thedRFIDSerialNumber;
-            TxPower_dBm = theoTxPower;
+            TxPower_dBm = thedTxPower;
             CoreEndpointName = thedCoreEndpoint;
             CoreRemoteUri = thedCoreRemoteUri;
             BayTag_Warehouse = thedWarehouse;
@@ -443,7 +443,7 @@ namespace RenroVo.Pridanor.TagVerify
 
             public static Version Version
             {
-                get { return AssemblyInfo.SResourceAssembly.GetName().Version; ; }
+                get { return AssemblyInfo.SResourceAssembly.GetName().Version; }
             }
 
             /// <summary>
